@@ -1,4 +1,3 @@
-Imports System.IO
 Imports Xunit
 
 Public Class MiveToTests
@@ -94,47 +93,18 @@ Public Class MiveToTests
         Assert.Contains("id=b2 onclick='ob_ft(this)' class=ob_td>Beta two</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table>", html)
         Assert.Contains("new ActiveXObject(""Microsoft.XMLHTTP"")", html)
 
-        Dim subTree As New miveTo.Tree
-        subTree.NodeSubTree = True
-        subTree.Add("root", "b2x", "Beta two child")
-        subTree.Add("root", "b2y", "Beta two second child")
-        Dim answer = subTree.HTML()
-
-        Assert.DoesNotContain("<SCRIPT", answer)
-        Assert.DoesNotContain("<LINK", answer)
+        Dim answer = AssertAnswersSubTree(New miveTo.Tree)
         Assert.DoesNotContain("valign=top", answer)
-        Assert.Matches("id=b2x .*id=b2y ", answer)
-        AssertEndsWithNotice(answer)
     End Sub
 
     <Fact>
     Public Sub SavesAndLoadsTheTreeAsXmlStringAndFile()
-        Dim xml = SampleTree().XML_WriteToString()
-        Dim fromString As New miveTo.Tree
-        fromString.XML_LoadFromString(xml)
-        Assert.Equal(xml, fromString.XML_WriteToString())
-        Assert.Matches("id=a1 .*id=b1 ", fromString.HTML())
-
-        Dim path = System.IO.Path.GetTempFileName()
-        Try
-            fromString.XML_WriteToFile(path)
-            Dim fromFile As New miveTo.Tree
-            fromFile.XML_LoadFromFile(path)
-            Assert.Equal(xml, fromFile.XML_WriteToString())
-        Finally
-            File.Delete(path)
-        End Try
+        AssertSavesAndLoadsXml(SampleTree(), Function() New miveTo.Tree)
     End Sub
 
     <Fact>
     Public Sub EmptyXmlStringOrPathIsIgnored()
-        Dim t = SampleTree()
-        Dim xml = t.XML_WriteToString()
-        t.XML_LoadFromString("")
-        t.XML_LoadFromFile("")
-        t.XML_WriteToFile("")
-
-        Assert.Equal(xml, t.XML_WriteToString())
+        AssertEmptyXmlStringOrPathIsIgnored(SampleTree())
     End Sub
 
 End Class
