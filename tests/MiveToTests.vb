@@ -41,7 +41,7 @@ Public Class MiveToTests
     End Sub
 
     <Fact>
-    Public Sub ShowIconsOffLeavesNodeIconsOutAndWidthAloneKeepsNoScrollWidth()
+    Public Sub ShowIconsOffLeavesNodeIconsOutAndScrollWidthNeedsAWidth()
         Dim t = SampleTree()
         t.ShowIcons = False
         t.Width_ScrollWider = "400px"
