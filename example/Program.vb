@@ -39,17 +39,22 @@ Module Program
         Return "<html><head><title>" & title & "</title><script src=""/stubs/ActiveXObject.js""></script></head><body>" & treeHtml & "</body></html>"
     End Function
 
-    ' miveTo.Tree and dalvoRa.Tree take the same Add calls: "b1" is selected, so "b" opens, and
-    ' "c" loads its children from the subtree URL.
-    Private Function SampleTree(ByVal tree As Object, ByVal subTreeUrl As String) As String
-        tree.Width = "320px"
-        tree.Height = "240px"
-        tree.SelectedNode_Id = "b1"
+    ' The nodes of every page, alike in the three parts' Add: "a" is expanded.
+    Private Sub AddNodes(ByVal tree As Object)
         tree.Add("root", "a", "Documents", True)
         tree.Add("a", "a1", "Letters")
         tree.Add("a", "a2", "Reports")
         tree.Add("root", "b", "Pictures")
         tree.Add("b", "b1", "Holidays")
+    End Sub
+
+    ' miveTo.Tree and dalvoRa.Tree: "b1" is selected, so "b" opens, and "c" loads its children from
+    ' the subtree URL.
+    Private Function SampleTree(ByVal tree As Object, ByVal subTreeUrl As String) As String
+        tree.Width = "320px"
+        tree.Height = "240px"
+        tree.SelectedNode_Id = "b1"
+        AddNodes(tree)
         tree.Add("root", "c", "Archive (loaded on demand)", False, "", subTreeUrl)
         Return tree.HTML()
     End Function
@@ -71,11 +76,7 @@ Module Program
     Private Function MibeTroTree() As String
         Dim tree As New mibeTro.Tree
         tree.Add("", "top", "mibeTro tree")
-        tree.Add("root", "a", "Documents", True)
-        tree.Add("a", "a1", "Letters")
-        tree.Add("a", "a2", "Reports")
-        tree.Add("root", "b", "Pictures")
-        tree.Add("b", "b1", "Holidays")
+        AddNodes(tree)
         Return tree.HTML()
     End Function
 
