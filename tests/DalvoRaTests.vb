@@ -78,7 +78,7 @@ Public Class DalvoRaTests
         t.Condensed = True
         Dim html = t.HTML()
 
-        Assert.Contains("e.style.backgroundColor = ""ccddee"";", html)
+        Assert.Contains("e.style.backgroundColor = ""#ccddee"";", html)
         Assert.DoesNotContain(".style.border", html)
         Assert.DoesNotContain(".style.margin", html)
 

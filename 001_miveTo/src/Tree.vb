@@ -22,7 +22,7 @@ Public Class Tree
     Public ShowIcons As Boolean
     Public TreeIcons_Path As String
     Public SelectedNode_Border As String = "1px solid #666666"
-    Public SelectedNode_Background_Color As String = "ccddee"
+    Public SelectedNode_Background_Color As String = "#ccddee"
     Public SelectedNode_Enable As Boolean = True
     Public SelectedNode_Id As String
     Public NodeSubTree As Boolean = False
@@ -179,7 +179,7 @@ Public Class Tree
     Public Sub XML_LoadFromFile(ByVal PathFile)
         If IsDBNull(PathFile) = True Or PathFile = "" Then : Exit Sub : End If
         xDoc.Load(PathFile)
-        ArrayL = 10000
+        ArrayL = xDoc.GetElementsByTagName("*").Count
     End Sub
     Public Sub New()
         xDoc.XmlResolver = Nothing
@@ -194,13 +194,16 @@ Public Class Tree
     Public Sub XML_LoadFromString(ByVal xmlStrings)
         If IsDBNull(xmlStrings) = True Or xmlStrings = "" Then : Exit Sub : End If
         xDoc.LoadXml(xmlStrings)
-        ArrayL = 10000
+        ArrayL = xDoc.GetElementsByTagName("*").Count
     End Sub
     Public Function HTML() As String
         Dim xml_ChildNodes As XmlNodeList
         Dim xml_Nodes As XmlNodeList
         Dim xml_parent_Nodes As XmlNodeList
         Dim xml_SubNodes As XmlNodeList
+        ' Copies of the style fields: HTML() wraps these, so the fields keep what the page set.
+        Dim Width_ScrollWider As String = Me.Width_ScrollWider, Width As String = Me.Width, Height As String = Me.Height
+        Dim BackgroundImage As String = Me.BackgroundImage, BackgroundColor As String = Me.BackgroundColor
 
         ReDim ArrayHTML(ArrayL * 2 + 30)
         ArrayL = 0

@@ -21,7 +21,7 @@ Public Class Tree
     Public TreeIcons_Path As String
     Public TreeStyle_Path As String
     Public SelectedNode_Border As String = "1px solid #666666"
-    Public SelectedNode_Background_Color As String = "ccddee"
+    Public SelectedNode_Background_Color As String = "#ccddee"
     Public SelectedNode_Enable As Boolean = True
     Public SelectedNode_Id As String
     Public Condensed As Boolean = False
@@ -162,7 +162,7 @@ Public Class Tree
         Else
             Dim lng As Boolean
             lng = doc.Load(PathFile)
-            i = 10000
+            i = doc.GetElementsByTagName("*").Count
         End If
     End Sub
 
@@ -176,7 +176,7 @@ Public Class Tree
             Exit Sub
         Else
             doc.LoadXml(s)
-            i = 10000
+            i = doc.GetElementsByTagName("*").Count
         End If
     End Sub
 
@@ -192,6 +192,9 @@ Public Class Tree
     Public Function HTML() As String
         Dim ind As Integer
         Dim k_size As XmlNodeList
+        ' Copies of the style fields: HTML() wraps these, so the fields keep what the page set.
+        Dim Width_ScrollWider As String = Me.Width_ScrollWider, Width As String = Me.Width, Height As String = Me.Height
+        Dim BackgroundImage As String = Me.BackgroundImage, BackgroundColor As String = Me.BackgroundColor
 
         ReDim arrString(i * 2 + 30)
         i = 0

@@ -151,6 +151,9 @@ Public Class Tree
         Dim tmpList1 As System.Xml.XmlNodeList
         Dim tmpList2 As System.Xml.XmlNodeList
         Dim tmpList3 As System.Xml.XmlNodeList
+        ' Copies of the style fields: HTML() wraps these, so the fields keep what the page set.
+        Dim Width_ScrollWider As String = Me.Width_ScrollWider, Width As String = Me.Width, Height As String = Me.Height
+        Dim BackgroundImage As String = Me.BackgroundImage, BackgroundColor As String = Me.BackgroundColor
 
         ' check if there is a width for the scroll container
         If Width_ScrollWider <> "" Then Width_ScrollWider = " style=""width:" & Width_ScrollWider & ";"""
@@ -183,7 +186,7 @@ Public Class Tree
         lineCount = lineCount + 1
         lines(lineCount) = "function ob_os(e){" & vbCrLf & "    if (e != null) {" & vbCrLf & "    if (e.tagName == ""TABLE"" && e.className == ""ob_zz"") {" & vbCrLf & "            ob_wo(e.parentNode.parentNode.firstChild.firstChild);" & vbCrLf & "    }" & vbCrLf & "    else {" & vbCrLf & "        ob_os(e.parentNode);" & vbCrLf & "    }" & vbCrLf & "}}" & vbCrLf & vbCrLf
         lineCount = lineCount + 1
-        lines(lineCount) = "function ob_c(os) {" & vbCrLf & "    if (typeof op != ""undefined"") {" & vbCrLf & "        op.style.backgroundColor = bg;" & vbCrLf & "        op.style.border = ""none"";" & vbCrLf & "}" & vbCrLf & "    bg = os.style.backgroundColor;" & vbCrLf & "    os.style.backgroundColor = ""ccddee"";" & vbCrLf & "    os.style.border = ""1px solid #999999"";" & vbCrLf & "    op = os;" & vbCrLf & "}" & vbCrLf & "//-->" & vbCrLf & "</SCRIPT>" & vbCrLf
+        lines(lineCount) = "function ob_c(os) {" & vbCrLf & "    if (typeof op != ""undefined"") {" & vbCrLf & "        op.style.backgroundColor = bg;" & vbCrLf & "        op.style.border = ""none"";" & vbCrLf & "}" & vbCrLf & "    bg = os.style.backgroundColor;" & vbCrLf & "    os.style.backgroundColor = ""#ccddee"";" & vbCrLf & "    os.style.border = ""1px solid #999999"";" & vbCrLf & "    op = os;" & vbCrLf & "}" & vbCrLf & "//-->" & vbCrLf & "</SCRIPT>" & vbCrLf
         lineCount = lineCount + 1
 
         ' ChildNodes(0) is the <root> element that every top-level node is added under.
