@@ -6,9 +6,6 @@ Public Class Tree
     Private nod As XmlElement
     Private node_new As XmlNode
     Private nod_find As XmlNode
-    Private obj As XmlNode
-    Private nodS As XmlNode
-    Private nod_last As XmlNode
     Private nod_parent As XmlNode
 
     Public BackgroundColor As String
@@ -160,8 +157,7 @@ Public Class Tree
         If IsDBNull(PathFile) Or PathFile = "" Then
             Exit Sub
         Else
-            Dim lng As Boolean
-            lng = doc.Load(PathFile)
+            doc.Load(PathFile)
             i = doc.GetElementsByTagName("*").Count
         End If
     End Sub

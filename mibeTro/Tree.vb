@@ -2,10 +2,7 @@ Public Class Tree
     Dim xmlDoc As System.Xml.XmlDocument
     Dim xmlElem As System.Xml.XmlElement
     Dim xmlNode As System.Xml.XmlNode
-    Dim xmlNodeChecked As System.Xml.XmlNode
-    Dim xmlNodeCurrent As System.Xml.XmlNode
     Dim xmlNodeRoot As System.Xml.XmlNode
-    Dim xmlNodeParent As System.Xml.XmlNode
     Public BackgroundColor As String
     Public BackgroundImage As String
     Public Height As String
@@ -148,9 +145,6 @@ Public Class Tree
     ' render html
     Public Function HTML() As String
         Dim topList As System.Xml.XmlNodeList
-        Dim tmpList1 As System.Xml.XmlNodeList
-        Dim tmpList2 As System.Xml.XmlNodeList
-        Dim tmpList3 As System.Xml.XmlNodeList
         ' Copies of the style fields: HTML() wraps these, so the fields keep what the page set.
         Dim Width_ScrollWider As String = Me.Width_ScrollWider, Width As String = Me.Width, Height As String = Me.Height
         Dim BackgroundImage As String = Me.BackgroundImage, BackgroundColor As String = Me.BackgroundColor
@@ -190,20 +184,17 @@ Public Class Tree
         lineCount = lineCount + 1
 
         ' ChildNodes(0) is the <root> element that every top-level node is added under.
-        xmlNodeChecked = xmlDoc.DocumentElement.ChildNodes(0)
+        xmlNodeRoot = xmlDoc.DocumentElement.ChildNodes(0)
 
         topList = xmlDoc.DocumentElement.ChildNodes(0).ChildNodes
 
         lines(lineCount) = vbCrLf & "<!--   ASP TreeView component   http://www.tree-vendor.example   -->" & vbCrLf & vbCrLf & "<div id=""divTree"" name=""divTree"" style=""" & BackgroundColor & BackgroundImage & Width & Height & "overflow:auto;""><div" & Width_ScrollWider & ">" & rootHtml & "<table cellspacing=0 cellpadding=0 border=0 style=""display:block;"">"
         lineCount = lineCount + 1
-        loadNodeChildren(topList, xmlNodeChecked)
+        loadNodeChildren(topList, xmlNodeRoot)
         lines(lineCount) = "</table></div></div>" & vbCrLf & vbCrLf & "<!--   ASP TreeView component   http://www.tree-vendor.example   -->" & vbCrLf & vbCrLf
         lineCount = lineCount + 1
 
         If Not (topList Is Nothing) Then topList = Nothing
-        If Not (tmpList1 Is Nothing) Then tmpList1 = Nothing
-        If Not (tmpList2 Is Nothing) Then tmpList2 = Nothing
-        If Not (tmpList3 Is Nothing) Then tmpList3 = Nothing
 
         If addCount > 21 Then
             lines(lineCount) = "<div style=""width:160; font:10px verdana; border:1px solid #999999; background:eeeeee; text-align:center;"">&nbsp;<br><a href=""http://www.tree-vendor.example"">tree-vendor.example</a><br>&nbsp;<br>Evaluation has expired.<br><a href=""http://www.tree-vendor.example/treeview/purchase.asp"">Info...</a><br>&nbsp;</div>" & vbCrLf & "<!--   ASP TreeView component   http://www.tree-vendor.example   -->" & vbCrLf & vbCrLf

@@ -4,12 +4,9 @@ Public Class Tree
 
     Private xDoc As XmlDocument = New XmlDocument
     Private NewNode As XmlElement
-    Private xNode_Tree As XmlNode
     Private xNode_SubTree As XmlNode
     Private xNode_Selected_Node As XmlNode
-    Private xNode_Current As XmlNode
 
-    Private xNode_Root As XmlNode
     Private xNode_ParentNode As XmlNode
     Public BackgroundColor As String
     Public BackgroundImage As String
@@ -198,9 +195,6 @@ Public Class Tree
     End Sub
     Public Function HTML() As String
         Dim xml_ChildNodes As XmlNodeList
-        Dim xml_Nodes As XmlNodeList
-        Dim xml_parent_Nodes As XmlNodeList
-        Dim xml_SubNodes As XmlNodeList
         ' Copies of the style fields: HTML() wraps these, so the fields keep what the page set.
         Dim Width_ScrollWider As String = Me.Width_ScrollWider, Width As String = Me.Width, Height As String = Me.Height
         Dim BackgroundImage As String = Me.BackgroundImage, BackgroundColor As String = Me.BackgroundColor
@@ -367,9 +361,6 @@ Public Class Tree
         End If
 
         If Not xml_ChildNodes Is Nothing Then : xml_ChildNodes = Nothing : End If
-        If Not xml_Nodes Is Nothing Then : xml_Nodes = Nothing : End If
-        If Not xml_parent_Nodes Is Nothing Then : xml_parent_Nodes = Nothing : End If
-        If Not xml_SubNodes Is Nothing Then : xml_SubNodes = Nothing : End If
 
         ArrayHTML(ArrayL) = _
                         "" & vbCrLf & "<!--   ASP TreeView component   http://www.vendor.example   -->" & vbCrLf & vbCrLf
