@@ -13,9 +13,9 @@ Public Class Tree
     Public Height As String
     Public Width As String
     Public Width_ScrollWider As String
-    Private ALargeTreeSoNeedSubTree As Boolean
-    Private _TreeNodes As String
-    Private _TreeId As String
+    Private RootRowAdded As Boolean
+    Private _RootRowStart As String
+    Private _RootRowEnd As String
     Public ShowIcons As Boolean
     Public TreeIcons_Path As String
     Public SelectedNode_Border As String = "1px solid #666666"
@@ -23,7 +23,7 @@ Public Class Tree
     Public SelectedNode_Enable As Boolean = True
     Public SelectedNode_Id As String
     Public NodeSubTree As Boolean = False
-    Private _onclicktb As String
+    Private _SelectOnClick As String
     Private ArrayHTML() As String
     Private ArrayL As Long
 
@@ -33,12 +33,12 @@ Public Class Tree
         Dim NodeExp As String
         Dim NodeParent As XmlNodeList
 
-        If NodeSubTree = True Then : ALargeTreeSoNeedSubTree = True : End If
+        If NodeSubTree = True Then : RootRowAdded = True : End If
 
-        If ALargeTreeSoNeedSubTree = False Then
-            ALargeTreeSoNeedSubTree = True
-            _TreeNodes = "<table cellspacing=0 cellpadding=0 border=0><tr><td width=19 valign=top><img src='" & TreeIcons_Path & "/" & ImgSrc & "'></td><td "
-            _TreeId = "class=ob_td>" & TextOrHTML & "</td></tr></table>"
+        If RootRowAdded = False Then
+            RootRowAdded = True
+            _RootRowStart = "<table cellspacing=0 cellpadding=0 border=0><tr><td width=19 valign=top><img src='" & TreeIcons_Path & "/" & ImgSrc & "'></td><td "
+            _RootRowEnd = "class=ob_td>" & TextOrHTML & "</td></tr></table>"
         End If
 
         If Expanded = True Then
@@ -73,51 +73,51 @@ Public Class Tree
 
         Dim i_Count As Integer
         Dim xmlNode_html As String
-        Dim divid As String
-        Dim expless As String
-        Dim imgpath As String
+        Dim vertical_style As String
+        Dim node_display As String
+        Dim toggle_img As String
         Dim icon_html As String
-        Dim xmlNode_imgId As String
+        Dim xmlNode_img As String
         Dim vertical_path As String
         Dim sNodeSubTreeURL As String
-        Dim variables As String
+        Dim id_attribute As String
         Dim ChildNode As XmlNode
         Dim xml_ChildNodes As XmlNodeList
 
         For i_Count = 0 To NodeElements.Count - 1
             ChildNode = xDoc_XmlElement.ChildNodes(i_Count)
             xmlNode_html = ChildNode.Attributes(0).Value
-            imgpath = ChildNode.Attributes(2).Value
-            xmlNode_imgId = ChildNode.Attributes(1).Value
+            toggle_img = ChildNode.Attributes(2).Value
+            xmlNode_img = ChildNode.Attributes(1).Value
             sNodeSubTreeURL = ChildNode.Attributes(3).Value
 
-            variables = "id=" & ChildNode.Name & " "
+            id_attribute = "id=" & ChildNode.Name & " "
 
-            If imgpath = "1" Then : imgpath = "minus" : expless = "block" : Else : imgpath = "plusik" : expless = "none" : End If
+            If toggle_img = "1" Then : toggle_img = "minus" : node_display = "block" : Else : toggle_img = "plusik" : node_display = "none" : End If
             xml_ChildNodes = ChildNode.ChildNodes
 
             If i_Count = NodeElements.Count - 1 Then
                 vertical_path = "_l"
-                divid = ""
+                vertical_style = ""
             Else
                 vertical_path = ""
-                divid = "background-image: url('" & TreeIcons_Path & "/vertical.gif');"
+                vertical_style = "background-image: url('" & TreeIcons_Path & "/vertical.gif');"
             End If
 
             If ShowIcons Then
-                icon_html = "<td width=1 class=ob_ic><img width=16 class=ob_ic src='" & TreeIcons_Path & "/" & xmlNode_imgId & "'></td>"
+                icon_html = "<td width=1 class=ob_ic><img width=16 class=ob_ic src='" & TreeIcons_Path & "/" & xmlNode_img & "'></td>"
             Else
                 icon_html = ""
             End If
 
             If xml_ChildNodes.Count > 0 Then
-                ArrayHTML(ArrayL) = "<tr><td width=1 class=ob_ic style=""" & divid & _
+                ArrayHTML(ArrayL) = "<tr><td width=1 class=ob_ic style=""" & vertical_style & _
                                     """><img width=19 class=ob_ic src='" & _
-                                    TreeIcons_Path & "/" & imgpath & vertical_path & _
+                                    TreeIcons_Path & "/" & toggle_img & vertical_path & _
                                     ".gif' onclick=""ob_wk(this, '')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & _
-                                    icon_html & "<td " & variables & _onclicktb & "class=ob_td>" & xmlNode_html & _
+                                    icon_html & "<td " & id_attribute & _SelectOnClick & "class=ob_td>" & xmlNode_html & _
                                     "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:" & _
-                                    expless & ";"">"
+                                    node_display & ";"">"
                 ArrayL = ArrayL + 1
                 GetSubNodes(xml_ChildNodes, ChildNode)
                 ArrayHTML(ArrayL) = "</table></td></tr>"
@@ -132,20 +132,20 @@ Public Class Tree
                 End If
                 ArrayL = ArrayL + 1
                 ArrayHTML(ArrayL) = "<td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & _
-                                    icon_html & "<td " & variables & _onclicktb & "class=ob_td>" & xmlNode_html & _
+                                    icon_html & "<td " & id_attribute & _SelectOnClick & "class=ob_td>" & xmlNode_html & _
                                     "</td></tr></table></td></tr>"
                 ArrayL = ArrayL + 1
             ElseIf xml_ChildNodes.Count = 0 And sNodeSubTreeURL <> "" Then
                 If ShowIcons Then
-                    icon_html = "<td width=1 class=ob_ic><img width=16 class=ob_ic src='" & TreeIcons_Path & "/" & xmlNode_imgId & "'></td>"
+                    icon_html = "<td width=1 class=ob_ic><img width=16 class=ob_ic src='" & TreeIcons_Path & "/" & xmlNode_img & "'></td>"
                 Else
                     icon_html = ""
                 End If
-                ArrayHTML(ArrayL) = "<tr><td width=1 class=ob_ic style=""" & divid & _
+                ArrayHTML(ArrayL) = "<tr><td width=1 class=ob_ic style=""" & vertical_style & _
                                     """><img width=19 class=ob_ic src='" & _
                                     TreeIcons_Path & "/plusik_l.gif' onclick=""ob_wk(this, '" & JsEscape(sNodeSubTreeURL) & _
                                     "')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & _
-                                    icon_html & "<td " & variables & _onclicktb & "class=ob_td>" & xmlNode_html & _
+                                    icon_html & "<td " & id_attribute & _SelectOnClick & "class=ob_td>" & xmlNode_html & _
                                     "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table></td></tr>"
                 ArrayL = ArrayL + 1
             End If
@@ -220,9 +220,9 @@ Public Class Tree
             BackgroundColor = "background:" & BackgroundColor & "; "
         End If
         If SelectedNode_Enable Then
-            _onclicktb = "onclick='ob_ft(this)' "
+            _SelectOnClick = "onclick='ob_ft(this)' "
         Else
-            _onclicktb = ""
+            _SelectOnClick = ""
         End If
 
         If Not NodeSubTree Then
@@ -336,15 +336,15 @@ Public Class Tree
         ArrayL = ArrayL + 1
         ArrayHTML(ArrayL) = "<div id=""divTree"" name=""divTree"" style=""" & _
                             BackgroundColor & BackgroundImage & Width & Height & _
-                            "overflow-X:auto; overflow-Y:auto;""><div" & Width_ScrollWider & ">" & _TreeNodes
+                            "overflow-X:auto; overflow-Y:auto;""><div" & Width_ScrollWider & ">" & _RootRowStart
         ArrayL = ArrayL + 1
 
-        If Not NodeSubTree And _TreeNodes <> "" Then
-            ArrayHTML(ArrayL) = _onclicktb
+        If Not NodeSubTree And _RootRowStart <> "" Then
+            ArrayHTML(ArrayL) = _SelectOnClick
             ArrayL = ArrayL + 1
         End If
 
-        ArrayHTML(ArrayL) = _TreeId & "<table cellspacing=0 cellpadding=0 border=0 style=""display:block;"">"
+        ArrayHTML(ArrayL) = _RootRowEnd & "<table cellspacing=0 cellpadding=0 border=0 style=""display:block;"">"
         ArrayL = ArrayL + 1
 
         GetSubNodes(xml_ChildNodes, xNode_ParentNode)
