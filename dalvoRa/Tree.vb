@@ -24,7 +24,7 @@ Public Class Tree
     Public Condensed As Boolean = False
     Public NodeSubTree As Boolean = False
 
-    Private html_selected_node_id As String
+    Private html_onclick As String
 
     Private arrString() As String
     Private i As Long
@@ -65,7 +65,7 @@ Public Class Tree
     Private Sub ob_node_r(ByVal node_list As XmlNodeList, ByVal node As XmlNode)
         Dim j As Int32
         Dim node_html As XmlNode
-        Dim kk As XmlNodeList
+        Dim child_nodes As XmlNodeList
         Dim img, TextOrHTML, display, imgT, id, sUrl, icon As String
 
         For j = 0 To node_list.Count - 1
@@ -90,7 +90,7 @@ Public Class Tree
                 display = "none"
             End If
 
-            kk = node_html.ChildNodes
+            child_nodes = node_html.ChildNodes
 
             If ShowIcons Then
                 icon = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & img & "'></td>"
@@ -98,17 +98,17 @@ Public Class Tree
                 icon = ""
             End If
 
-            If kk.Count > 0 Then
+            If child_nodes.Count > 0 Then
 
-                arrString(i) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/" & imgT & ".gif' onclick=""ob_wk(this, '')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_selected_node_id & "class=ob_td>" & TextOrHTML & "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:" & display & ";"">"
+                arrString(i) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/" & imgT & ".gif' onclick=""ob_wk(this, '')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_onclick & "class=ob_td>" & TextOrHTML & "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:" & display & ";"">"
                 i = i + 1
 
-                ob_node_r(kk, node_html)
+                ob_node_r(child_nodes, node_html)
 
                 arrString(i) = "</table></td></tr>"
                 i = i + 1
 
-            ElseIf kk.Count = 0 And sUrl = "" Then
+            ElseIf child_nodes.Count = 0 And sUrl = "" Then
 
                 If ShowIcons Then
                     arrString(i) = "<tr><td class=ob_ic>&nbsp;</td>"
@@ -117,10 +117,10 @@ Public Class Tree
                 End If
                 i = i + 1
 
-                arrString(i) = "<td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_selected_node_id & "class=ob_td>" & TextOrHTML & "</td></tr></table></td></tr>"
+                arrString(i) = "<td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_onclick & "class=ob_td>" & TextOrHTML & "</td></tr></table></td></tr>"
                 i = i + 1
 
-            ElseIf kk.Count = 0 And sUrl <> "" Then
+            ElseIf child_nodes.Count = 0 And sUrl <> "" Then
 
                 If ShowIcons Then
                     icon = "<td class=ob_ic><img class=ob_ic src='" & TreeIcons_Path & "/" & img & "'></td>"
@@ -129,7 +129,7 @@ Public Class Tree
                 End If
                 i = i + 1
 
-                arrString(i) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/plusik.gif' onclick=""ob_wk(this, '" & sUrl & "')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_selected_node_id & "class=ob_td>" & TextOrHTML & "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table></td></tr>"
+                arrString(i) = "<tr><td class=ob_ic><img class=ob_ic src='" & TreeStyle_Path & "/plusik.gif' onclick=""ob_wk(this, '" & sUrl & "')""></td><td><table cellspacing=0 cellpadding=0 border=0 class=ob_zz><tr>" & icon & "<td " & id & html_onclick & "class=ob_td>" & TextOrHTML & "</td></tr></table><table cellspacing=0 cellpadding=0 border=0 style=""display:NONE;""><TR><TD class=ob_td style=""color:#666666;"">Loading ...</TD></TR></table></td></tr>"
                 i = i + 1
 
             End If
@@ -138,8 +138,8 @@ Public Class Tree
         If Not node_html Is Nothing Then
             node_html = Nothing
         End If
-        If Not kk Is Nothing Then
-            kk = Nothing
+        If Not child_nodes Is Nothing Then
+            child_nodes = Nothing
         End If
 
     End Sub
@@ -214,9 +214,9 @@ Public Class Tree
         End If
 
         If SelectedNode_Enable Then
-            html_selected_node_id = "onclick='ob_ft(this)' "
+            html_onclick = "onclick='ob_ft(this)' "
         Else
-            html_selected_node_id = ""
+            html_onclick = ""
         End If
 
         If Not NodeSubTree Then
